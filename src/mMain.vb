@@ -66,13 +66,13 @@ Module mMain
             'Create the LLMX in the LEAP Link Directory
             oFileInfo = My.FilePaths.mFilePaths.ReturnDocToLeapXMLFilename()
             'file content 
+            ' The matter and document GUIDs always come from argument positions 1 and 2,
+            ' wherever the keyword appeared. With fewer than three arguments this throws before
+            ' the file is created, and ErrorHandler reports it.
+            Dim sFileContent As String = String.Format("<LEAP_Data><Action>Open_Link</Action><Matter_GUID>{0}</Matter_GUID><Document_GUID>{1}</Document_GUID></LEAP_Data>", My.Application.CommandLineArgs(1), My.Application.CommandLineArgs(2))
+            WriteDebugInfo(String.Format("File Content: {0}", sFileContent))
             'open file stream
             Using oFileStream As FileStream = New FileStream(oFileInfo.FullName, FileMode.CreateNew, FileAccess.ReadWrite)
-                ' The matter and document GUIDs always come from argument positions 1 and 2,
-                ' wherever the keyword appeared. With fewer than three arguments this throws, and
-                ' ErrorHandler reports it.
-                Dim sFileContent As String = String.Format("<LEAP_Data><Action>Open_Link</Action><Matter_GUID>{0}</Matter_GUID><Document_GUID>{1}</Document_GUID></LEAP_Data>", My.Application.CommandLineArgs(1), My.Application.CommandLineArgs(2))
-                WriteDebugInfo(String.Format("File Content: {0}", sFileContent))
                 bArray = System.Text.Encoding.ASCII.GetBytes(sFileContent)
                 'write content to file
                 oFileStream.Write(bArray, 0, bArray.Length)
