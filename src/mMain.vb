@@ -15,9 +15,11 @@ Module mMain
 
             ' Arguments are handled in order. An exception from any of them ends the loop, so
             ' later arguments are not processed.
+            Dim iArg As Integer = 0
             For Each sArg As String In My.Application.CommandLineArgs
                 sArg = sArg.Trim
-                WriteDebugInfo("Arg " & (My.Application.CommandLineArgs.IndexOf(sArg) + 1).ToString("000") & ": " & sArg)
+                iArg += 1
+                WriteDebugInfo("Arg " & iArg.ToString("000") & ": " & sArg)
 
                 ' Matching ignores case because the argument and each case label are both
                 ' upper-cased.
