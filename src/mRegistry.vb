@@ -87,7 +87,8 @@ Module mRegistry
     End Sub
 
     ''' <summary>
-    ''' Overload for numeric values such as EditFlags 65536 (&amp;H10000).
+    ''' Overload for numeric values such as EditFlags 65536 (&amp;H10000), written as a DWORD, the
+    ''' type the shell reads.
     ''' </summary>
     Private Sub SetRegistryValue(ByVal sPath As String, ByVal sKeyName As String, ByVal lKeyValue As Long)
 
@@ -95,7 +96,7 @@ Module mRegistry
         If CLng(My.Computer.Registry.GetValue(sPath, sKeyName, Nothing)) <> lKeyValue Then
             ' CLng of Nothing is 0. A missing value is written for any non-zero lKeyValue and
             ' skipped when lKeyValue is 0.
-            My.Computer.Registry.SetValue(sPath, sKeyName, lKeyValue)
+            My.Computer.Registry.SetValue(sPath, sKeyName, lKeyValue, Microsoft.Win32.RegistryValueKind.DWord)
         End If
 
     End Sub
