@@ -2,8 +2,8 @@ Module mTools
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Public Function EncloseInQuotes(ByVal sValue As String) As String
-        ' Chr(34) is the double quote. For example, C:\My App\x.exe becomes "C:\My App\x.exe".
-        Return Chr(34) & sValue & Chr(34)
+        ' For example, C:\My App\x.exe becomes "C:\My App\x.exe".
+        Return ControlChars.Quote & sValue & ControlChars.Quote
     End Function
 
     <System.Diagnostics.DebuggerStepThrough()> _

@@ -80,7 +80,7 @@ Public Class LLMHandlerRun
     End Function
 
     Private Shared Function EncloseInQuotes(ByVal sValue As String) As String
-        Return Chr(34) & sValue & Chr(34)
+        Return ControlChars.Quote & sValue & ControlChars.Quote
     End Function
 
 End Class

@@ -10,7 +10,7 @@ Public Class LLMHandlerTests
         Dim sLog As String = oRun.Run("-iNSTALL")
 
         Assert.Contains("SetFileAssociation = Success", sLog)
-        Dim sProgram As String = Chr(34) & oRun.sExe & Chr(34)
+        Dim sProgram As String = ControlChars.Quote & oRun.sExe & ControlChars.Quote
         Dim sLinkIcon As String = """C:\Program Files (x86)\LEAP Office\Cloud\Resources\Images\link.ico"",0"
         For Each sClasses As String In {"HKEY_CLASSES_ROOT\", "HKEY_LOCAL_MACHINE\SOFTWARE\Classes\"}
             For Each asType() As String In {({".llm", "LLM Handler", "Pelvato Precedent File", sProgram & ",0"}),
