@@ -21,7 +21,7 @@ Module mMain
                 iArg += 1
                 WriteDebugInfo("Arg " & iArg.ToString("000") & ": " & sArg)
 
-                ' Matching ignores case because the argument and each case label are both
+                ' Matching ignores case because the argument and each keyword label are both
                 ' upper-cased.
                 Select Case sArg.ToUpper
 
@@ -29,7 +29,7 @@ Module mMain
                         'Associate an LLM file with this processor
                         Call mRegistry.SetFileAssociation()
 
-                    Case (String.Empty.ToUpper)
+                    Case String.Empty
                         WriteDebugInfo("Empty Arg")
 
                     ' The link case uses the next two arguments as GUIDs, so it stops the loop to

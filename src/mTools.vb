@@ -41,7 +41,7 @@ Module mTools
                 System.Diagnostics.Process.Start(My.DirectoryPaths.mDirectoryPaths.LEAPDesktopEXE.ToString)
                 bLEAPInstalled = True
             ElseIf My.DirectoryPaths.mDirectoryPaths.LEAPCloudEXE.Exists Then
-                System.Diagnostics.Process.Start(My.DirectoryPaths.mDirectoryPaths.LEAPCloudEXE.FullName.ToString)
+                System.Diagnostics.Process.Start(My.DirectoryPaths.mDirectoryPaths.LEAPCloudEXE.FullName)
                 bLEAPInstalled = True
             End If
 
