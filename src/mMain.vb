@@ -58,7 +58,7 @@ Module mMain
     ''' FileMode.CreateNew throws if a file with that name already exists. That leaves the result as
     ''' Failure.
     ''' </summary>
-    Private Sub ProcessLEAPLink(sArgs As String)
+    Private Sub ProcessLEAPLink(sArg As String)
 
         Dim bArray() As Byte = Nothing
         Dim oFileInfo As FileInfo = Nothing
